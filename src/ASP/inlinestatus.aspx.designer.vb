@@ -10,6 +10,7 @@ Imports Telerik.Web.UI
 Namespace ASP
 Public Class passwords_handshake_inlinestatus_aspx
     Inherits Global.passwords_handshake_inlinestatus
+    Implements System.Web.SessionState.IRequiresSessionState
 
     Public Sub New()
         Me.AppRelativeVirtualPath = "~/passwords/handshake/inlinestatus.aspx"
