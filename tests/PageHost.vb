@@ -16,7 +16,10 @@ Public Class PageHost
 
     Public Shared Function Create() As PageHost
         Dim build As String = AppDomain.CurrentDomain.BaseDirectory
-        Dim root As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Dim root As String = Path.Combine(build, "site-root")
+        If Directory.Exists(root) Then
+            Directory.Delete(root, True)
+        End If
         Directory.CreateDirectory(Path.Combine(root, "bin"))
         Directory.CreateDirectory(Path.Combine(root, "App_Data"))
         File.Copy(Path.Combine(build, "site", "Web.config"), Path.Combine(root, "Web.config"))
