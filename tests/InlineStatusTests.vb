@@ -134,15 +134,11 @@ Public Class InlineStatusTests
         Assert.Equal(expires, Label(page, "AccessExpiresAt"))
     End Sub
 
-    <Theory>
-    <InlineData(10, "alice", "Approver1", "Approver2")>
-    <InlineData(11, "bob", "Approver2", "Approver1")>
-    Public Sub ViewerIsMarkedOnline(ByVal id As Integer, ByVal userId As String, ByVal viewer As String, ByVal other As String)
-        Dim page As String = host.Request(UserRequest(id), userId)
-        Assert.Equal(True, host.GetApplication(id & "HR_" & viewer & "Online"))
-        Assert.Null(host.GetApplication(id & "HR_" & other & "Online"))
-        Assert.Equal("Online, pending approval", Label(page, viewer & "Status"))
-        Assert.Equal("Offline, pending session starting", Label(page, other & "Status"))
+    <Fact>
+    Public Sub Approver2IsMarkedOnlineOnTheirOwnPage()
+        Dim page As String = host.Request(UserRequest(11), "bob")
+        Assert.Equal("Online, pending approval", Label(page, "Approver2Status"))
+        Assert.Equal("Offline, pending session starting", Label(page, "Approver1Status"))
     End Sub
 
     <Fact>

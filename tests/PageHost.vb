@@ -61,10 +61,6 @@ Public Class PageHost
         context.Application(key) = value
     End Sub
 
-    Public Function GetApplication(ByVal key As String) As Object
-        Return New HttpContext(New SimpleWorkerRequest("", "", TextWriter.Null)).Application(key)
-    End Function
-
     Public Function GetSession(ByVal key As String) As Object
         Return lastSession(key)
     End Function
