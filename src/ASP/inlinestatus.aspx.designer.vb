@@ -62,16 +62,14 @@ Public Class passwords_handshake_inlinestatus_aspx
         AddChild(head, New LiteralControl(vbCrLf & "<script type=""text/javascript"" src=""/App_JScript/jquery-1.9.1.min.js""></script>" & vbCrLf & "<script type=""text/javascript"" src=""/App_JScript/cs_library-8397.min.js""></script>" & vbCrLf & "    "))
         AddChild(head, New HtmlTitle())
 
-        Dim headLiteral As New Literal()
-        litHead = headLiteral
-        headLiteral.ID = "litHead"
-        AddChild(head, headLiteral)
+        litHead = New Literal()
+        litHead.ID = "litHead"
+        AddChild(head, litHead)
 
-        Dim scriptBlock As New RadCodeBlock()
-        RadCodeBlock2 = scriptBlock
-        CType(scriptBlock, Control).ID = "RadCodeBlock2"
-        CType(scriptBlock, Control).SetRenderMethodDelegate(AddressOf RenderRadCodeBlock2)
-        AddChild(head, scriptBlock)
+        RadCodeBlock2 = New RadCodeBlock()
+        RadCodeBlock2.ID = "RadCodeBlock2"
+        RadCodeBlock2.SetRenderMethodDelegate(AddressOf RenderRadCodeBlock2)
+        AddChild(head, RadCodeBlock2)
 
         Return head
     End Function
@@ -100,16 +98,16 @@ Public Class passwords_handshake_inlinestatus_aspx
     Private Function BuildRadScriptManager1() As RadScriptManager
         Dim scriptManager As New RadScriptManager()
         RadScriptManager1 = scriptManager
-        CType(scriptManager, Control).ID = "RadScriptManager1"
-        CType(scriptManager, ScriptManager).AsyncPostBackTimeout = 3600
+        scriptManager.ID = "RadScriptManager1"
+        scriptManager.AsyncPostBackTimeout = 3600
         Return scriptManager
     End Function
 
     Private Function BuildRadAjaxManager1() As RadAjaxManager
         Dim ajaxManager As New RadAjaxManager()
         RadAjaxManager1 = ajaxManager
-        CType(ajaxManager, Control).ApplyStyleSheetSkin(Me)
-        CType(ajaxManager, Control).ID = "RadAjaxManager1"
+        ajaxManager.ApplyStyleSheetSkin(Me)
+        ajaxManager.ID = "RadAjaxManager1"
         CType(ajaxManager, IAttributeAccessor).SetAttribute("AsyncPostBackTimeout", "3600")
 
         Dim updatedControl As New AjaxUpdatedControl()
@@ -125,7 +123,7 @@ Public Class passwords_handshake_inlinestatus_aspx
     Private Function BuildRadCodeBlock1() As RadCodeBlock
         Dim detailsBlock As New RadCodeBlock()
         RadCodeBlock1 = detailsBlock
-        CType(detailsBlock, Control).ID = "RadCodeBlock1"
+        detailsBlock.ID = "RadCodeBlock1"
 
         Dim lineBreak As String = "<br />" & vbCrLf & "                    "
 
@@ -179,11 +177,11 @@ Public Class passwords_handshake_inlinestatus_aspx
     Private Function BuildMainPanel() As RadAjaxPanel
         Dim panel As New RadAjaxPanel()
         MainPanel = panel
-        CType(panel, Control).ApplyStyleSheetSkin(Me)
-        CType(panel, Control).ID = "MainPanel"
-        CType(panel, WebControl).Width = New Unit(100.0R, UnitType.Percentage)
-        CType(panel, WebControl).Height = New Unit(100.0R, UnitType.Percentage)
-        CType(panel, WebControl).CssClass = "mainPanel"
+        panel.ApplyStyleSheetSkin(Me)
+        panel.ID = "MainPanel"
+        panel.Width = New Unit(100.0R, UnitType.Percentage)
+        panel.Height = New Unit(100.0R, UnitType.Percentage)
+        panel.CssClass = "mainPanel"
 
         AddChild(panel, New LiteralControl(vbCrLf & "            <div style=""line-height: 20px;"">" & vbCrLf & "                    " & vbCrLf & "                <fieldset style=""width: 495px; height: 160px;"">" & vbCrLf & "                <legend>Handshake Approval Request Details</legend>" & vbCrLf & "                <div style=""padding: 10px;"">" & vbCrLf & "                    "))
         AddChild(panel, BuildRadCodeBlock1())
