@@ -95,9 +95,7 @@ Public Class passwords_handshake_inlinestatus
     End Sub
 
     Protected Sub QueryHandshakeRequest()
-        Dim titleText As String = ""
         Dim dt As New DataTable
-        Dim isDataPresent As Boolean = False
         Dim permissionText As String = ""
         Dim accessExpiresAtText As String
 
@@ -267,8 +265,7 @@ Public Class passwords_handshake_inlinestatus
                 Handshake.DeclineHandshakeRequest(Request.QueryString("HandshakeRequestID"), Hidden_PasswordListID.Text, Hidden_PasswordList.Text, Hidden_Title.Text, Hidden_UserID.Text, Hidden_UserName.Text, Hidden_SecurityGroupID.Text, Hidden_SecurityGroupName.Text)
             End If
 
-            Dim sb As String = "HandshakeDeclined();"
-            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "CloseWindow", sb.ToString, True)
+            ScriptManager.RegisterStartupScript(Me, Me.GetType(), "CloseWindow", "HandshakeDeclined();", True)
         End If
     End Sub
 
